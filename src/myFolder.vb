@@ -26,7 +26,7 @@ Public Module myFolder
     ''' The folder that holds the file.
     ''' </summary>
     Public Function Path(ByVal FileName As String) As String
-        Return IO.Path.GetDirectoryName(FileName)
+        Return myFile.Path(FileName)
     End Function
 
     ''' <summary>
