@@ -345,7 +345,8 @@ Public Class wpfInstall
 
     Private Sub LoadWelcome()
         btnBack.IsEnabled = False
-        btnNext.IsEnabled = True
+        ' Next stays off once DisableTab has run, as it does on load for a missing archive.
+        btnNext.IsEnabled = tbpFolder.IsEnabled
         ' The install tab stays reachable only while the licence box is ticked.
         tbpInstall.IsEnabled = ckbLicense.IsChecked
         btnNext.Content = "Pokračovat"
