@@ -310,8 +310,8 @@ Public Class wpfInstall
 
     Private Sub tabMain_SelectionChanged(ByVal sender As System.Object, ByVal e As System.Windows.Controls.SelectionChangedEventArgs) Handles tabMain.SelectionChanged
         ' SelectionChanged can fire while the XAML is still loading, before wMain_Loaded has
-        ' created ZJShareMem.
-        If ZJShareMem Is Nothing Then Exit Sub
+        ' created ZJShareMem, and bubbles up from the backup list, which loads no page.
+        If ZJShareMem Is Nothing Or e.Source IsNot tabMain Then Exit Sub
         If IsNothing(tabMain.SelectedItem) Then Exit Sub
         Select Case CType(tabMain.SelectedItem, TabItem).Name
             Case "tbpWelcome"

@@ -138,10 +138,11 @@ Class wpfUninstall
 #Region "Stránka: Úvod"
     ''' <summary>
     ''' Each page is built when its tab is selected, so selecting tbpUninstall starts the work. The
-    ''' ZJShareMem check ignores selection changes raised before Loaded has created it.
+    ''' ZJShareMem check ignores selection changes raised before Loaded has created it, and the
+    ''' Source check those that bubble up from the file list.
     ''' </summary>
     Private Sub tabMain_SelectionChanged(ByVal sender As Object, ByVal e As System.Windows.Controls.SelectionChangedEventArgs) Handles tabMain.SelectionChanged
-        If Not ZJShareMem Is Nothing AndAlso Not IsNothing(tabMain.SelectedItem) Then
+        If e.Source Is tabMain AndAlso Not ZJShareMem Is Nothing AndAlso Not IsNothing(tabMain.SelectedItem) Then
             Select Case CType(tabMain.SelectedItem, System.Windows.Controls.TabItem).Name
                 Case "tbpWelcome"
                     LoadWelcome()
