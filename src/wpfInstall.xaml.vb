@@ -545,6 +545,12 @@ Public Class wpfInstall
 
     Private Sub bgwInstall_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles bgwInstall.RunWorkerCompleted
         ZJShareMem.ResetMemory()
+        If e.Error IsNot Nothing Then
+            ' Install threw on the worker thread: the program is neither run nor reported installed.
+            ShowInfo("--- INSTALACE SELHALA: " & e.Error.Message & " ---")
+            btnNext.IsEnabled = True
+            Exit Sub
+        End If
         If ckbRun.IsChecked Then
             ShowInfo("Probíhá spouštění aplikace")
             ' Destination now holds the full path of the main executable, set during Install.

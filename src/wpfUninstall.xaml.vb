@@ -369,6 +369,12 @@ Class wpfUninstall
     Private Sub bgwInstall_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles bgwInstall.RunWorkerCompleted
         ' Shared memory is cleared when the work ends, as it also is on close.
         ZJShareMem.ResetMemory()
+        If e.Error IsNot Nothing Then
+            ' Install threw on the worker thread, e.g. the backup folder can't be made.
+            ShowInfo("--- ODINSTALACE SELHALA: " & e.Error.Message & " ---")
+            btnNext.IsEnabled = True
+            Exit Sub
+        End If
         ' Vše je dokončeno
         ShowInfo("--- ODINSTALACE DOKONČENA ---")
         If bBackup Then Launch(Me, BackupPath)
