@@ -635,8 +635,9 @@ Public Class wpfInstall
 
         ShowInfo("Probíhá kopírování odinstalace")
         ' The installer copies itself into the install folder, and that copy becomes the
-        ' uninstaller that UninstallString and the Start menu entry point to.
-        myFile.Copy(InstExeFullPath, InstallPath & "\" & myFile.Name(InstExeFullPath, True), False)
+        ' uninstaller that UninstallString and the Start menu entry point to. An older copy is
+        ' replaced, since it refuses to remove a newer version; the running file itself stays.
+        myFile.Copy(InstExeFullPath, InstallPath & "\" & myFile.Name(InstExeFullPath, True), LCase(myFile.Path(InstExeFullPath)) <> LCase(InstallPath))
         myFile.Delete(InstallPath & "\Uninstall.exe", True, False)
         ' Adds 2 of the four fixed steps; the registry entry and the shortcuts add one each, and
         ' these must stay in step with the + 5 in nMax or the bar will not end at 100.
