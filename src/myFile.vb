@@ -21,15 +21,15 @@ Public Module myFile
 
     ''' <summary>
     ''' Removes the file; True when it is gone afterwards, also when it never was. A file that can't
-    ''' be removed gives False and no message. Every caller passes True, False for Silent and
-    ''' ToRecycleBin; the file is always removed outright.
+    ''' be removed, or an empty name, gives False and no message. Every caller passes True, False
+    ''' for Silent and ToRecycleBin; the file is always removed outright.
     ''' </summary>
     Public Function Delete(ByVal FileName As String, ByVal Silent As Boolean, ByVal ToRecycleBin As Boolean) As Boolean
         Try
             IO.File.Delete(FileName)
         Catch ex As Exception
         End Try
-        Return Not IO.File.Exists(FileName)
+        Return FileName <> "" AndAlso Not IO.File.Exists(FileName)
     End Function
 
     ''' <summary>

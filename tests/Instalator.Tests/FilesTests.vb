@@ -32,6 +32,8 @@ Public Class FilesTests
     <Fact>
     Public Sub DeleteIsTrueOnceTheFileIsGone()
         Assert.True(myFile.Delete(IO.Path.Combine(Folder, "missing.exe"), True, False))
+        ' Install empties the path of a registered file that it keeps; nothing is unpacked then.
+        Assert.False(myFile.Delete("", True, False))
         Dim FileName As String = MakeFile("StrewnTea.exe")
         Assert.True(myFile.Delete(FileName, True, False))
         Assert.False(IO.File.Exists(FileName))
