@@ -44,7 +44,7 @@ Friend Module modMain
                     .Name = "Kalendar"
                     .Extension = "exe"
                     .Version = "3.4.5"
-                    .Size = CLng(830)
+                    .Size = 830
                 End With
                 With sFiles(1)
                     .Name = "KalendarDat"
@@ -63,7 +63,7 @@ Friend Module modMain
                     .Name = "Microsoft.Win32.TaskScheduler"
                     .Extension = "dll"
                     .Version = "2.3.4"
-                    .Size = CLng(220)
+                    .Size = 220
                 End With
             Case "STARTzjs"
                 With App
@@ -211,7 +211,7 @@ Friend Module modMain
                     .Name = "MP3Loader"
                     .Extension = "exe"
                     .Version = "3.4.0"
-                    .Size = CLng(670)
+                    .Size = 670
                 End With
                 With sFiles(1)
                     .Name = "MP3Loader"
