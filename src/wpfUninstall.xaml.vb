@@ -28,11 +28,11 @@ Class wpfUninstall
         If UBound(Process.GetProcessesByName(Process.GetCurrentProcess.ProcessName)) > 0 Then End
         mySystem = New clsSystem()
         ZJShareMem = New SharedMemory
-        Dim functionSourceUri As New System.Uri("/Inst" & App.SafeName & ";component/pics/" & App.SafeName & ".ico", UriKind.Relative)
+        Dim uriProgIco As New System.Uri("/Inst" & App.SafeName & ";component/pics/" & App.SafeName & ".ico", UriKind.Relative)
         ' The window icon is set only on framework 4 or later.
-        If mySystem.Framework >= 4 Then Icon = UriToImageSource(functionSourceUri)
+        If mySystem.Framework >= 4 Then Icon = UriToImageSource(uriProgIco)
         If App.SafeName = "MP3Loader" Or App.SafeName = "MusicEncyclopedia" Then
-            imgIcon.Source = UriToImageSource(functionSourceUri)
+            imgIcon.Source = UriToImageSource(uriProgIco)
         Else
             imgIcon.Source = System.Windows.Application.Current.FindResource(App.SafeName)
         End If
@@ -87,19 +87,19 @@ Class wpfUninstall
         '  oldVer can be more specific than newVer, i.e. "1.10.2" vs "1.10.2.8"
         '  newVer can be more specific than oldVer, i.e "1.10" vs. "1.10.0.6"
         ' Returns 0 if they are the same
-        Dim vOut As String() = Split(newVer, ".")
-        Dim vIn As String() = Split(oldVer, ".")
-        Dim loopResult As Integer = 0
-        For i As Integer = 0 To UBound(vOut)
-            If i > UBound(vIn) Then
+        Dim nVer As String() = Split(newVer, ".")
+        Dim oVer As String() = Split(oldVer, ".")
+        Dim compVal As Integer = 0
+        For i As Integer = 0 To UBound(nVer)
+            If i > UBound(oVer) Then
                 Return 1
             End If
-            loopResult = CInt(vOut(i)) - CInt(vIn(i))
-            If Not 0 = loopResult Then
-                Return loopResult
+            compVal = CInt(nVer(i)) - CInt(oVer(i))
+            If Not 0 = compVal Then
+                Return compVal
             End If
         Next
-        Return loopResult
+        Return compVal
     End Function
 
     Private Function GetVersion(ByVal FullFileName As String, Optional ByVal Size As Integer = 4) As String
