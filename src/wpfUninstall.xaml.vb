@@ -5,7 +5,7 @@ Class wpfUninstall
     Dim CkbLoaded As Boolean
     Dim arrDatabaze As New ArrayList
     Dim arrNastaveni As New ArrayList
-    WithEvents bgwInstall As New System.ComponentModel.BackgroundWorker
+    WithEvents bgwUninstall As New System.ComponentModel.BackgroundWorker
     Dim bBackup As Boolean ' pokud je třeba zálohovat instalační soubor
     Dim bUninstall As Boolean ' pokud je třeba odebrat aplikační soubor
     Dim bSetBackup As Boolean ' pokud je třeba zálohovat Data
@@ -234,7 +234,7 @@ Class wpfUninstall
         Ext = ""
         For i As Integer = 0 To UBound(sFiles) ' pak nastavení
             ' Settings are the non-database files marked OnlyRemove. The program-file loop in
-            ' Install skips them, so they are removed only through this list.
+            ' Uninstall skips them, so they are removed only through this list.
             If Not sFiles(i).Database And sFiles(i).OnlyRemove Then Ext &= (If(Ext = "", "", ";")) & sFiles(i).Name & "." & sFiles(i).Extension
         Next
         arrNastaveni.Clear()
@@ -309,7 +309,7 @@ Class wpfUninstall
         bSetRemove = ckbSetRemove.IsChecked
         bDatRemove = ckbDatRemove.IsChecked
         BackupPath = txtFolder.Text
-        bgwInstall.RunWorkerAsync()
+        bgwUninstall.RunWorkerAsync()
     End Sub
 
     ' funkce, která se používá v rámci threadu pro přístup k prvkům formu
@@ -318,7 +318,7 @@ Class wpfUninstall
     Public Delegate Function CheckedCallback(ByVal CKB As CheckBox) As Boolean
 
     Private Sub SetInto(ByVal [Text] As String)
-        ' Dává do lblStatus (nadpis),
+        ' Dává do lblUninstall (nadpis),
         If Me.lblUninstall.Dispatcher.CheckAccess = True Then
             Me.lblUninstall.Text = [Text]
         Else
@@ -328,7 +328,7 @@ Class wpfUninstall
     End Sub
 
     Private Sub AddInfo(ByVal [Text] As String)
-        ' Přidává text do txtInfo a scrolluje tam
+        ' Přidává text do txtUninstall a scrolluje tam
         If Me.txtUninstall.Dispatcher.CheckAccess = True Then
             Me.txtUninstall.Text &= vbNewLine & [Text]
             Me.txtUninstall.ScrollToEnd()
@@ -353,24 +353,24 @@ Class wpfUninstall
 
 #Region "Spuštění instalace programu (viditelný kód)"
 
-    Private Sub bgwInstall_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles bgwInstall.DoWork
+    Private Sub bgwUninstall_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles bgwUninstall.DoWork
         ShowInfo("--- ZAHÁJENÍ ODINSTALACE ---")
         Dim worker As System.ComponentModel.BackgroundWorker = CType(sender, System.ComponentModel.BackgroundWorker)
-        ' Set before Install calls ReportProgress, which would throw otherwise.
+        ' Set before Uninstall calls ReportProgress, which would throw otherwise.
         worker.WorkerReportsProgress = True
         ' Vlastní obsah práce
-        Install(worker, e)
+        Uninstall(worker, e)
     End Sub
 
-    Private Sub bgwInstall_ProgressChanged(ByVal sender As Object, ByVal e As System.ComponentModel.ProgressChangedEventArgs) Handles bgwInstall.ProgressChanged
-        pgbInstall.Value = e.ProgressPercentage
+    Private Sub bgwUninstall_ProgressChanged(ByVal sender As Object, ByVal e As System.ComponentModel.ProgressChangedEventArgs) Handles bgwUninstall.ProgressChanged
+        pgbUninstall.Value = e.ProgressPercentage
     End Sub
 
-    Private Sub bgwInstall_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles bgwInstall.RunWorkerCompleted
+    Private Sub bgwUninstall_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles bgwUninstall.RunWorkerCompleted
         ' Shared memory is cleared when the work ends, as it also is on close.
         ZJShareMem.ResetMemory()
         If e.Error IsNot Nothing Then
-            ' Install threw on the worker thread, e.g. the backup folder can't be made.
+            ' Uninstall threw on the worker thread, e.g. the backup folder can't be made.
             ShowInfo("--- ODINSTALACE SELHALA: " & e.Error.Message & " ---")
             btnNext.IsEnabled = True
             Exit Sub
@@ -384,7 +384,7 @@ Class wpfUninstall
 #End Region
 
 #Region "Odinstalace aplikace (skrytý kód)"
-    Private Sub Install(ByVal worker As System.ComponentModel.BackgroundWorker, ByVal e As System.ComponentModel.DoWorkEventArgs)
+    Private Sub Uninstall(ByVal worker As System.ComponentModel.BackgroundWorker, ByVal e As System.ComponentModel.DoWorkEventArgs)
         Dim progressBar, maxFiles As Integer
         ' Získání počtu prvků progressbaru
         'odinstalace aplikace
