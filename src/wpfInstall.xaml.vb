@@ -141,9 +141,9 @@ Public Class wpfInstall
         End If
 
         Dim strFiltr As String = ""
-        For pMax As Integer = 0 To UBound(sFiles)
-            If sFiles(pMax).Database Then
-                strFiltr &= If(strFiltr = "", "", ";") & sFiles(pMax).Name & "." & sFiles(pMax).Extension
+        For pPos As Integer = 0 To UBound(sFiles)
+            If sFiles(pPos).Database Then
+                strFiltr &= If(strFiltr = "", "", ";") & sFiles(pPos).Name & "." & sFiles(pPos).Extension
             End If
         Next
         If strFiltr <> "" Then
@@ -155,11 +155,11 @@ Public Class wpfInstall
         End If
 
         strFiltr = ""
-        For pMax As Integer = 0 To UBound(sFiles)
+        For pPos As Integer = 0 To UBound(sFiles)
             ' Settings are the non-database entries marked OnlyRemove; they are never unpacked,
             ' only restored from backup.
-            If sFiles(pMax).Database = False And sFiles(pMax).OnlyRemove Then
-                strFiltr &= If(strFiltr = "", "", ";") & sFiles(pMax).Name & "." & sFiles(pMax).Extension
+            If sFiles(pPos).Database = False And sFiles(pPos).OnlyRemove Then
+                strFiltr &= If(strFiltr = "", "", ";") & sFiles(pPos).Name & "." & sFiles(pPos).Extension
             End If
         Next
         If strFiltr <> "" Then
@@ -445,7 +445,7 @@ Public Class wpfInstall
             End If
             ' Applies the same naming rule as on load, so the chosen folder gets a subfolder named
             ' after the app.
-            Instalator.modMain.InstallPath = fo.SelectFolder
+            InstallPath = fo.SelectFolder
             If LCase(myFolder.Name(InstallPath)) <> LCase(App.Name) And LCase(myFolder.Name(InstallPath)) <> LCase(App.SafeName) Then
                 InstallPath &= "\" & App.SafeName
             End If
@@ -671,18 +671,18 @@ Public Class wpfInstall
         ShowInfo("Probíhá zápis do registru")
         ' An elevated run writes under code 4, the same one used at startup to find a previous
         ' InstallLocation; other runs use code 2.
-        Dim q As Integer = If(mySystem.AdminRole, 4, 2)
-        myRegister.CreateValue(q, RegPathUninstall, "DisplayIcon", sFiles(0).Destination)
-        myRegister.CreateValue(q, RegPathUninstall, "DisplayName", App.Name)
-        myRegister.CreateValue(q, RegPathUninstall, "DisplayVersion", App.Version)
-        myRegister.CreateValue(q, RegPathUninstall, "HelpLink", "http://vb.welrator.net")
+        Dim Hive As Integer = If(mySystem.AdminRole, 4, 2)
+        myRegister.CreateValue(Hive, RegPathUninstall, "DisplayIcon", sFiles(0).Destination)
+        myRegister.CreateValue(Hive, RegPathUninstall, "DisplayName", App.Name)
+        myRegister.CreateValue(Hive, RegPathUninstall, "DisplayVersion", App.Version)
+        myRegister.CreateValue(Hive, RegPathUninstall, "HelpLink", "http://vb.welrator.net")
         ' The next elevated install reads this value back to reuse the folder.
-        myRegister.CreateValue(q, RegPathUninstall, "InstallLocation", InstallPath)
-        myRegister.CreateValue(q, RegPathUninstall, "Publisher", "norlalor")
-        myRegister.CreateValue(q, RegPathUninstall, "UninstallString", InstallPath & "\" & myFile.Name(InstExeFullPath, True))
-        myRegister.CreateValue(q, RegPathUninstall, "UrlInfoAbout", "http://vb.welrator.net")
-        myRegister.CreateValue(q, RegPathUninstall, "UrlUpdateInfo", "http://vb.welrator.net")
-        myRegister.CreateValue(q, RegPathUninstall, "DefaultLanguage", If(Lge, "Czech", "English"))
+        myRegister.CreateValue(Hive, RegPathUninstall, "InstallLocation", InstallPath)
+        myRegister.CreateValue(Hive, RegPathUninstall, "Publisher", "norlalor")
+        myRegister.CreateValue(Hive, RegPathUninstall, "UninstallString", InstallPath & "\" & myFile.Name(InstExeFullPath, True))
+        myRegister.CreateValue(Hive, RegPathUninstall, "UrlInfoAbout", "http://vb.welrator.net")
+        myRegister.CreateValue(Hive, RegPathUninstall, "UrlUpdateInfo", "http://vb.welrator.net")
+        myRegister.CreateValue(Hive, RegPathUninstall, "DefaultLanguage", If(Lge, "Czech", "English"))
         n += 1
         worker.ReportProgress((n / nMax) * 100)
 
@@ -707,8 +707,7 @@ Public Class wpfInstall
                 End If
             Next
             'Shortcut odinstalace do nabídky start
-            Dim ShortCutName2 As String = "Odebrat " & App.Name
-            CreateShortcut(StartMenu & "\" & ShortCutName2 & ".lnk", InstallPath & "\" & myFile.Name(InstExeFullPath, True), App.Popis)
+            CreateShortcut(StartMenu & "\Odebrat " & App.Name & ".lnk", InstallPath & "\" & myFile.Name(InstExeFullPath, True), App.Popis)
         End If
 
         '  TVORBA SHORTCUT PLOCHA
