@@ -184,8 +184,8 @@ Public Class wpfInstall
 
         ' NASTAV TOOLTIPS
         lblMadeBy.ToolTip = "http://vb.welrator.net"
-        lblSQL.ToolTip = "http://www.microsoft.com/cs-cz/download/details.aspx?id=30709"
-        lblFramework.ToolTip = "http://www.microsoft.com/cs-cz/download/details.aspx?id=17851"
+        lblSQL.ToolTip = SQLpage
+        lblFramework.ToolTip = FWpage
 
         LoadWelcome()
 
@@ -279,12 +279,12 @@ Public Class wpfInstall
     End Sub
 
     Private Sub lblFramework_MouseDown(sender As Object, e As Input.MouseButtonEventArgs) Handles lblFramework.MouseDown
-        Launch(Me, "http://www.microsoft.com/cs-cz/download/details.aspx?id=17851")
+        Launch(Me, FWpage)
     End Sub
 
     Private Sub lblSQL_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Input.MouseButtonEventArgs) Handles lblSQL.MouseDown
         SQLwebClicked = True
-        Launch(Me, "http://www.microsoft.com/cs-cz/download/details.aspx?id=30709")
+        Launch(Me, SQLpage)
     End Sub
 
     Private Sub btnNext_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles btnNext.Click
@@ -324,7 +324,7 @@ Public Class wpfInstall
                     Dim w As New wpfDialog(Me, "Aplikace vyžaduje knihovny SQL Server Compact " & App.SQL & " " & If(mySystem.Is64bit, "x64", "x86") & "." & vbCrLf & vbCrLf & "Pokračujte na stránky Microsoft Download Center.", Me.Title, "varovani", "Pokračovat", "", False, False, "", 30, False)
                     w.ShowDialog()
 
-                    Launch(Me, "http://www.microsoft.com/cs-cz/download/details.aspx?id=30709")
+                    Launch(Me, SQLpage)
                 End If
             Case "tbpLicense"
                 LoadLicence()

@@ -118,10 +118,10 @@ Class wpfUninstall
         lblMadeBy.Foreground = Brushes.Black
     End Sub
     Private Sub lblFramework_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Input.MouseButtonEventArgs)
-        Launch(Me, "http://www.microsoft.com/cs-cz/download/details.aspx?id=17851")
+        Launch(Me, FWpage)
     End Sub
     Private Sub lblSQL_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Input.MouseButtonEventArgs)
-        Launch(Me, "http://www.microsoft.com/cs-cz/download/details.aspx?id=30709")
+        Launch(Me, SQLpage)
     End Sub
 
 #Region "Ovládací tlačítka"
