@@ -81,9 +81,9 @@ Public Class wpfInstall
         'NAPLNĚNÍ CESTY INSTALACE
         '=========================
         If mySystem.AdminRole Then
-            InstallPath = Environment.GetFolderPath(Environment.SpecialFolder.ProgramFiles) & "\norlalor"
+            InstallPath = Environment.GetFolderPath(Environment.SpecialFolder.ProgramFiles) & "\" & Company
         Else
-            InstallPath = Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData) & "\norlalor"
+            InstallPath = Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData) & "\" & Company
         End If
 
         ' Appends SafeName unless the folder is already named after the app (case-insensitive), so
@@ -678,7 +678,7 @@ Public Class wpfInstall
         myRegister.CreateValue(Hive, RegPathUninstall, "HelpLink", "http://vb.welrator.net")
         ' The next elevated install reads this value back to reuse the folder.
         myRegister.CreateValue(Hive, RegPathUninstall, "InstallLocation", InstallPath)
-        myRegister.CreateValue(Hive, RegPathUninstall, "Publisher", "norlalor")
+        myRegister.CreateValue(Hive, RegPathUninstall, "Publisher", Company)
         myRegister.CreateValue(Hive, RegPathUninstall, "UninstallString", InstallPath & "\" & myFile.Name(InstExeFullPath, True))
         myRegister.CreateValue(Hive, RegPathUninstall, "UrlInfoAbout", "http://vb.welrator.net")
         myRegister.CreateValue(Hive, RegPathUninstall, "UrlUpdateInfo", "http://vb.welrator.net")
@@ -691,7 +691,7 @@ Public Class wpfInstall
 
         If bMenu Then
             ShowInfo("Probíhá vytváření nabídky ve start menu")
-            Dim StartMenu As String = Environment.GetFolderPath(Environment.SpecialFolder.Programs) & "\norlalor\" & App.Name
+            Dim StartMenu As String = Environment.GetFolderPath(Environment.SpecialFolder.Programs) & "\" & Company & "\" & App.Name
             myFolder.Create(StartMenu)
             For pPos As Integer = 0 To UBound(sFiles)
                 If LCase(sFiles(pPos).Extension) = "exe" And sFiles(pPos).OnlyRemove = False Then

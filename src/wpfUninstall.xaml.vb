@@ -462,8 +462,8 @@ Class wpfUninstall
 
             ShowInfo("Probíhá odstraňování zástupců")
             'zástupce ve složce programs
-            If myFolder.Delete((Environment.GetFolderPath(Environment.SpecialFolder.Programs)) & "\norlalor\" & App.Name, True, True) Then
-                myFolder.Delete((Environment.GetFolderPath(Environment.SpecialFolder.Programs)) & "\norlalor", True, False)
+            If myFolder.Delete(Environment.GetFolderPath(Environment.SpecialFolder.Programs) & "\" & Company & "\" & App.Name, True, True) Then
+                myFolder.Delete(Environment.GetFolderPath(Environment.SpecialFolder.Programs) & "\" & Company, True, False)
             End If
             'zástupce na ploše
             myFile.Delete(Environment.GetFolderPath(Environment.SpecialFolder.Desktop) & "\" & App.Name & ".lnk", True, False)
