@@ -170,7 +170,7 @@ Public Class wpfInstall
         End If
 
         ' Restore is offered and pre-ticked only when at least one backup file was found.
-        bBackup = If(arrDatabaze.Count = 0 And arrNastaveni.Count = 0, False, True)
+        bBackup = arrDatabaze.Count > 0 Or arrNastaveni.Count > 0
         ckbBackup.IsEnabled = bBackup
         ckbBackup.IsChecked = bBackup
 
@@ -218,13 +218,13 @@ Public Class wpfInstall
 
         sV = myRegister.QueryRegValue(4, "SOFTWARE\Wow6432Node\Microsoft\Microsoft SQL Server Compact Edition\v" & App.SQL, "Version", "")
         If sV.Length > 3 Then sV = sV.Substring(0, 3)
-        App.SQLInstalled = If(sV <> App.SQL, False, True)
+        App.SQLInstalled = (sV = App.SQL)
         ' On 64-bit systems, or when the Wow6432Node key gave no match, the native key is read as
         ' well, and its result replaces the first one.
         If mySystem.Is64bit Or Not App.SQLInstalled Then
             sV = myRegister.QueryRegValue(4, "SOFTWARE\Microsoft\Microsoft SQL Server Compact Edition\v" & App.SQL, "Version", "")
             If sV.Length > 3 Then sV = sV.Substring(0, 3)
-            App.SQLInstalled = If(sV <> App.SQL, False, True)
+            App.SQLInstalled = (sV = App.SQL)
         End If
     End Sub
 

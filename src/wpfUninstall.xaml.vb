@@ -218,7 +218,7 @@ Class wpfUninstall
         Dim Ext As String = ""
         For i As Integer = 0 To UBound(sFiles) ' nejprve posbíráme datové soubory
             ' Names are joined with ";" into one filter, e.g. "a.mdb;b.mdb".
-            If sFiles(i).Database Then Ext &= (If(Ext = "", "", ";")) & sFiles(i).Name & "." & sFiles(i).Extension
+            If sFiles(i).Database Then Ext &= If(Ext = "", "", ";") & sFiles(i).Name & "." & sFiles(i).Extension
         Next
         arrDatabaze.Clear()
         If Not Ext = "" Then
@@ -235,7 +235,7 @@ Class wpfUninstall
         For i As Integer = 0 To UBound(sFiles) ' pak nastavení
             ' Settings are the non-database files marked OnlyRemove. The program-file loop in
             ' Uninstall skips them, so they are removed only through this list.
-            If Not sFiles(i).Database And sFiles(i).OnlyRemove Then Ext &= (If(Ext = "", "", ";")) & sFiles(i).Name & "." & sFiles(i).Extension
+            If Not sFiles(i).Database And sFiles(i).OnlyRemove Then Ext &= If(Ext = "", "", ";") & sFiles(i).Name & "." & sFiles(i).Extension
         Next
         arrNastaveni.Clear()
         If Not Ext = "" Then
@@ -446,7 +446,7 @@ Class wpfUninstall
                     ' CheckInstallDir matched. Example: InstallPath "C:\Prog\App", Folder "bin",
                     ' file "x.dll" gives "C:\Prog\App\bin\x.dll"; a non-empty Destination replaces
                     ' the whole folder part.
-                    Dim FullFileName As String = (If(s.Destination = "", InstallPath & (If(s.Folder = "", "", "\" & s.Folder)), s.Destination)) & "\" & FileName
+                    Dim FullFileName As String = If(s.Destination = "", InstallPath & If(s.Folder = "", "", "\" & s.Folder), s.Destination) & "\" & FileName
                     ' Unregistering comes before deleting, while the file still exists at
                     ' FullFileName.
                     If s.Register Then
@@ -474,7 +474,7 @@ Class wpfUninstall
             ShowInfo("Probíhá čištění registru")
             ' Only one of the two registry locations searched at load is cleared, chosen by the
             ' current admin role.
-            myRegister.DeleteRegKey((If(mySystem.AdminRole = True, 4, 2)), RegPathUninstall, True)
+            myRegister.DeleteRegKey(If(mySystem.AdminRole, 4, 2), RegPathUninstall, True)
             progressBar += 1 : worker.ReportProgress(progressBar / maxFiles * 100)
         End If
     End Sub
