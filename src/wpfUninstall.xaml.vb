@@ -215,14 +215,14 @@ Class wpfUninstall
         lbxDatabaze.Items.Clear()
         txtFolder.Text = Environment.GetFolderPath(Environment.SpecialFolder.Desktop) & "\Zaloha " & App.SafeName
 
-        Dim Ext As String = ""
+        Dim strFiltr As String = ""
         For i As Integer = 0 To UBound(sFiles) ' nejprve posbíráme datové soubory
             ' Names are joined with ";" into one filter, e.g. "a.mdb;b.mdb".
-            If sFiles(i).Database Then Ext &= If(Ext = "", "", ";") & sFiles(i).Name & "." & sFiles(i).Extension
+            If sFiles(i).Database Then strFiltr &= If(strFiltr = "", "", ";") & sFiles(i).Name & "." & sFiles(i).Extension
         Next
         arrDatabaze.Clear()
-        If Not Ext = "" Then
-            arrDatabaze.AddRange(myFolder.GetFiles(DatabasePath, False, Ext, ""))
+        If Not strFiltr = "" Then
+            arrDatabaze.AddRange(myFolder.GetFiles(DatabasePath, False, strFiltr, ""))
             For Each s As String In arrDatabaze
                 lbxDatabaze.Items.Add(myFile.Name(s, True))
             Next
@@ -231,15 +231,15 @@ Class wpfUninstall
         ' because settings are added below.
         If lbxDatabaze.Items.Count > 3 Then Height = 360 + lbxDatabaze.Items.Count * 20
 
-        Ext = ""
+        strFiltr = ""
         For i As Integer = 0 To UBound(sFiles) ' pak nastavení
             ' Settings are the non-database files marked OnlyRemove. The program-file loop in
             ' Uninstall skips them, so they are removed only through this list.
-            If Not sFiles(i).Database And sFiles(i).OnlyRemove Then Ext &= If(Ext = "", "", ";") & sFiles(i).Name & "." & sFiles(i).Extension
+            If Not sFiles(i).Database And sFiles(i).OnlyRemove Then strFiltr &= If(strFiltr = "", "", ";") & sFiles(i).Name & "." & sFiles(i).Extension
         Next
         arrNastaveni.Clear()
-        If Not Ext = "" Then
-            arrNastaveni.AddRange(myFolder.GetFiles(SettingPath, False, Ext, ""))
+        If Not strFiltr = "" Then
+            arrNastaveni.AddRange(myFolder.GetFiles(SettingPath, False, strFiltr, ""))
             For Each s As String In arrNastaveni
                 lbxDatabaze.Items.Add(myFile.Name(s, True))
             Next
